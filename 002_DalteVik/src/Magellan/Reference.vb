@@ -956,4 +956,212 @@ Namespace Magellan
             End Get
         End Property
     End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.6.1087.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://MagellanAPI/")>  _
+    Public Enum SearchResultStatus
+        
+        Success
+        
+        InvalidSearch
+        
+        ExpressionTooComplex
+        
+        ResultExeedsCountLimit
+        
+        ResultExeedsServerLimit
+        
+        ResultExeedsUserLimit
+    End Enum
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.6.1087.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://MagellanAPI/")>  _
+    Public Enum SeriesStatus
+        
+        Ok
+        
+        UpToDate
+        
+        NotExists
+        
+        InvalidMnemonic
+        
+        InvalidSeriesType
+        
+        InvalidBank
+        
+        Ambiguous
+        
+        Unsubscribed
+    End Enum
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.6.1087.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://MagellanAPI/")>  _
+    Public Enum MnemonicPreference
+        
+        DRI
+        
+        WEFA
+    End Enum
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0")>  _
+    Public Delegate Sub TestCompletedEventHandler(ByVal sender As Object, ByVal e As TestCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0")>  _
+    Public Delegate Sub SearchCompletedEventHandler(ByVal sender As Object, ByVal e As SearchCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    Public Class SearchCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+        
+        Public ReadOnly Property Result() As IgiSearchResult
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(0),IgiSearchResult)
+            End Get
+        End Property
+        
+        Public ReadOnly Property ErrorInformation() As ExceptionInformation
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(1),ExceptionInformation)
+            End Get
+        End Property
+    End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0")>  _
+    Public Delegate Sub RefreshCompletedEventHandler(ByVal sender As Object, ByVal e As RefreshCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    Public Class RefreshCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+        
+        Public ReadOnly Property Result() As IgiRefreshResult()
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(0),IgiRefreshResult())
+            End Get
+        End Property
+        
+        Public ReadOnly Property ErrorInformation() As ExceptionInformation
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(1),ExceptionInformation)
+            End Get
+        End Property
+    End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0")>  _
+    Public Delegate Sub GetBanksCompletedEventHandler(ByVal sender As Object, ByVal e As GetBanksCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    Public Class GetBanksCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+        
+        Public ReadOnly Property Result() As IgiBank
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(0),IgiBank)
+            End Get
+        End Property
+        
+        Public ReadOnly Property ErrorInformation() As ExceptionInformation
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(1),ExceptionInformation)
+            End Get
+        End Property
+    End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0")>  _
+    Public Delegate Sub SetContextCompletedEventHandler(ByVal sender As Object, ByVal e As SetContextCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    Public Class SetContextCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+        
+        Public ReadOnly Property Result() As ExceptionInformation
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(0),ExceptionInformation)
+            End Get
+        End Property
+    End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0")>  _
+    Public Delegate Sub GetContextCompletedEventHandler(ByVal sender As Object, ByVal e As GetContextCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1087.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    Public Class GetContextCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+        
+        Public ReadOnly Property Result() As System.Nullable(Of Integer)
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(0),System.Nullable(Of Integer))
+            End Get
+        End Property
+        
+        Public ReadOnly Property MnemonicPreference() As System.Nullable(Of MnemonicPreference)
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(1),System.Nullable(Of MnemonicPreference))
+            End Get
+        End Property
+        
+        Public ReadOnly Property ErrorInformation() As ExceptionInformation
+            Get
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(2),ExceptionInformation)
+            End Get
+        End Property
+    End Class
 End Namespace
