@@ -212,7 +212,8 @@ Public Class EiaParser
     End Function
 
     ''' <summary>
-    ''' Observations come from the last "data" array read with skipping off.
+    ''' Observations come from the "data" array of the last series read; there are none when it
+    ''' had none or was read with skipping on.
     ''' </summary>
     Public Sub FetchSeriesFromCache(ByRef attr As Object, ByRef vals As Object, ByRef ids As Object)
         Dim i As Integer
@@ -412,6 +413,8 @@ Public Class EiaParser
             ReDim seriesAttributeBufferVals(seriesAttributeBufferSize - 1)
         End If
         seriesAttributeBufferCount = -1
+        ' No observations until this series' "data" array is read
+        seriesObsBufferCount = 0
 
         ' Scan the attributes: default is just to store them as X - EViews Genr decides whether or not to accept
         i = 0
@@ -1080,6 +1083,7 @@ Public Class EiaParser
             ' -1.
             id = CStr(-1)
             url = Nothing
+            modified = Nothing
             Do
                 ReadToken()
                 If (t = JsonTokenType.EndObject) OrElse (t <> JsonTokenType.Key) Then

@@ -73,6 +73,17 @@ Public Class EiaParserTests
     End Sub
 
     <Fact>
+    Public Sub ReadSeriesInBulkFile_SeriesWithoutDataHasNoObservations()
+        Dim p As New EiaParser(New JsonReader("{""series_id"":""A.M"",""f"":""M"",""data"":[[""201003"",1]]}" & vbLf & "{""series_id"":""B.A"",""f"":""A""}"))
+        Assert.True(p.ScanBulkFile(True, 0, 0))
+        Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing
+        Assert.True(p.ReadSeriesInBulkFile("A.M", attr, vals, ids))
+        Assert.True(p.ReadSeriesInBulkFile("B.A", attr, vals, ids))
+        Assert.Empty(vals)
+        Assert.Empty(ids)
+    End Sub
+
+    <Fact>
     Public Sub ReadSeriesInBulkFile_UnknownIdGivesFalse()
         Dim attr As Object = Nothing
         Assert.False(ScannedBulkFile().ReadSeriesInBulkFile("PET.NOPE.M", attr, Nothing, Nothing))

@@ -410,6 +410,8 @@ Public Class Database
             Throw New System.Runtime.InteropServices.COMException(String.Empty, -2147220481)
         ElseIf (result.Status = Magellan.SeriesStatus.Unsubscribed) Then
             Throw New System.Runtime.InteropServices.COMException(String.Empty, -2147219467)
+        Else
+            Throw New System.Runtime.InteropServices.COMException(String.Empty, -2147220092)
         End If
 
     End Sub
