@@ -79,7 +79,6 @@ Public Class EiaParser
                                  ByRef duplicateCategoryCount As Integer) As Boolean
 
         Dim seriesInfo As EiaSeriesInfo
-        Dim seriesCount, categoryCount As Integer
         Dim position As Long
         Dim id As String
         Dim cid As Integer
@@ -87,8 +86,6 @@ Public Class EiaParser
         cachedSeriesInfo.Clear()
         cachedCategoryInfo.Clear()
 
-        seriesCount = 0
-        categoryCount = 0
         duplicateSeriesCount = 0
 
         Do
@@ -116,13 +113,11 @@ Public Class EiaParser
 
             Try
                 ' Hashtable.Add throws on a key already present. The first occurrence keeps
-                ' its location and only the duplicate count grows. seriesCount still includes
-                ' duplicates.
+                ' its location and only the duplicate count grows.
                 cachedSeriesInfo.Add(id, seriesInfo)
             Catch
                 duplicateSeriesCount += 1
             End Try
-            seriesCount += 1
         Loop
         If duplicateSeriesCount > 0 Then DebugBreak()
 
@@ -149,7 +144,6 @@ Public Class EiaParser
 
                 ' Record location
                 cachedCategoryInfo(cid).location = position
-                categoryCount += 1
             Loop
         End If
         If duplicateCategoryCount > 0 Then DebugBreak()
@@ -170,12 +164,12 @@ Public Class EiaParser
     ''' </summary>
     Public Function CacheSeriesInBulkFile(id As String, skipSeriesdata As Boolean) As Boolean
 
-        Dim str As Object
+        Dim seriesInfo As Object
 
         ' Restart at the specified location
-        str = cachedSeriesInfo(id)
-        If str IsNot Nothing Then
-            j.Restart(str.location)
+        seriesInfo = cachedSeriesInfo(id)
+        If seriesInfo IsNot Nothing Then
+            j.Restart(seriesInfo.location)
 
             ' Cache the series
             Return ReadSeries(Nothing, skipSeriesdata)
@@ -746,7 +740,6 @@ Public Class EiaParser
     ''' or it is filed under -1.
     ''' </summary>
     Public Function ReadChildCategoriesArray(parentId As Integer) As Boolean
-        Dim i As Integer
         Dim okay As Boolean
         Dim chinfo As Object
         Dim childId As Integer
@@ -754,7 +747,6 @@ Public Class EiaParser
 
         ReadToken()
         If t <> JsonTokenType.BeginArray Then Return False
-        i = 0
         Do
             PeekToken()
             If t = JsonTokenType.EndArray Then
@@ -775,7 +767,6 @@ Public Class EiaParser
                 chinfo.description = childDescription
                 cachedCategoryInfo.Add(childId, chinfo)
             End If
-            i = i + 1
         Loop
         ReadToken()
 
@@ -816,7 +807,6 @@ Public Class EiaParser
     ''' </summary>
     Private Function ReadChildSeriesArray(Optional parentId As Integer = -999) As Boolean
 
-        Dim i As Integer
         Dim okay As Boolean
         Dim sinfo As Object
         Dim seriesInfo As EiaSeriesInfo
@@ -824,7 +814,6 @@ Public Class EiaParser
 
         ReadToken()
         If t <> JsonTokenType.BeginArray Then Return False
-        i = 0
         Do
             PeekToken()
             If t = JsonTokenType.EndArray Then
@@ -869,8 +858,6 @@ Public Class EiaParser
                 ' Something unexpected happened
                 Return False
             End If
-
-            i = i + 1
         Loop
 
         ReadToken()
@@ -979,7 +966,7 @@ Public Class EiaParser
             i = 0
             For Each cid In ll
                 childIds(i) = CInt(cid)
-                cinfo = CType(cachedCategoryInfo(cid), EiaCategoryInfo)
+                cinfo = cachedCategoryInfo(cid)
                 childDescriptions(i) = cinfo.description
                 i += 1
             Next
@@ -1000,7 +987,7 @@ Public Class EiaParser
             i = 0
             For Each sid In ll
                 childSeriesNames(i) = CStr(sid)
-                sinfo = CType(cachedSeriesInfo(sid), EiaSeriesInfo)
+                sinfo = cachedSeriesInfo(sid)
                 childSeriesDescriptions(i) = sinfo.description
                 i += 1
             Next
@@ -1031,7 +1018,7 @@ Public Class EiaParser
             Else
                 str = cinfo.description & delim & str
             End If
-            cinfo = CType(cachedCategoryInfo(CInt(cinfo.parent)), EiaCategoryInfo)
+            cinfo = cachedCategoryInfo(cinfo.parent)
         Loop
         Return str
 
@@ -1053,7 +1040,6 @@ Public Class EiaParser
     ''' stops at the first token that is not a key.
     ''' </summary>
     Public Function ReadManifest(searchCategoryId As Integer, ByRef searchDatasetUrl As String, ByRef searchDatasetModified As Date) As Boolean
-        Dim key As Object                       ' Dataset name as a string
         Dim id, url As String
         Dim modified As Date
 
@@ -1075,8 +1061,6 @@ Public Class EiaParser
             If (t = JsonTokenType.EndObject) OrElse (t <> JsonTokenType.Key) Then Exit Do
 
             ' We have a new dataset
-            key = val
-
             ReadToken()
             If t <> JsonTokenType.BeginObject Then Return False
             ' The "-1" default means a dataset without "category_id" matches only a search for
