@@ -50,7 +50,6 @@ Public Class Database
         If (mgr.lastSuccessfulUsername Is Nothing) OrElse (server <> mgr.lastSuccessfulServer) OrElse (user <> mgr.lastSuccessfulUsername) OrElse (pass <> mgr.lastSuccessfulPassword) Then
 
             Try
-                Dim dummyNullable As Nullable(Of Integer)
                 Dim defaultMode As Nullable(Of Magellan.MnemonicPreference)
                 Dim errorInformation As New Magellan.ExceptionInformation
 
@@ -58,7 +57,7 @@ Public Class Database
                 ' This call only checks the login, and its return value is not used. Service
                 ' errors come back in errorInformation rather than as exceptions, so they are
                 ' checked on the next line.
-                dummyNullable = ws.GetContext(user, pass, appName, defaultMode, errorInformation)
+                ws.GetContext(user, pass, appName, defaultMode, errorInformation)
 
                 manager.HandleMagellanErrorInformation(errorInformation)
 
@@ -201,9 +200,9 @@ Public Class Database
         If SearchError IsNot Nothing Then
             Dim ex As Exception = SearchError
             SearchError = Nothing
-            Dim ex3 As System.Web.Services.Protocols.SoapException = TryCast(ex, System.Web.Services.Protocols.SoapException)
-            If ex3 IsNot Nothing Then
-                If (Not manager.HandleLoginExceptions(ex3)) Then Throw ex
+            Dim soapException As System.Web.Services.Protocols.SoapException = TryCast(ex, System.Web.Services.Protocols.SoapException)
+            If soapException IsNot Nothing Then
+                If (Not manager.HandleLoginExceptions(soapException)) Then Throw ex
             Else
                 Throw ex
             End If
@@ -242,10 +241,10 @@ Public Class Database
                 End If
 
 
-                Dim lastUpdate As Nullable(Of DateTime)
+                Dim unspecifiedDate As Nullable(Of DateTime)
                 ' Passing empty dates keeps the header's start and end and leaves the revision out
                 ' of linkid.
-                attr = TranslateAttributes(seriesHeader, lastUpdate, lastUpdate, lastUpdate)
+                attr = TranslateAttributes(seriesHeader, unspecifiedDate, unspecifiedDate, unspecifiedDate)
                 SearchResultIndex += 1
                 Return True
             ElseIf (SearchResult.Status = Magellan.SearchResultStatus.ResultExeedsCountLimit) Or _
@@ -254,14 +253,14 @@ Public Class Database
                 ' Running out of rows under a limit status raises an error instead of ending the
                 ' list. The message holds the total found, except for the count limit where it is
                 ' empty.
-                Dim accessKey As String = ""
+                Dim message As String = ""
                 If SearchResult.Status <> Magellan.SearchResultStatus.ResultExeedsCountLimit Then
-                    accessKey = SearchResult.TotalSeriesFound
+                    message = SearchResult.TotalSeriesFound
                 End If
                 ' The search is aborted before throwing so that later calls fail instead of
                 ' replaying stale rows.
                 SearchAbort()
-                Throw New System.Runtime.InteropServices.COMException(accessKey, -2147219469)
+                Throw New System.Runtime.InteropServices.COMException(message, -2147219469)
             Else
                 ' A normal end also resets the index, so a further SearchNext throws rather than
                 ' restarting.
@@ -289,7 +288,7 @@ Public Class Database
     ''' </summary>
     Private Shared Function GetIdString(ByRef igiId As Magellan.IgiSeriesIdForRefresh, ByVal includeRevision As Boolean) As String
         Dim objectId As String = ""
-        If ((igiId.Bank IsNot Nothing)) Then
+        If (igiId.Bank IsNot Nothing) Then
             objectId = igiId.Bank + "\"
         End If
         objectId = objectId + igiId.Mnemonic
@@ -349,8 +348,8 @@ Public Class Database
                 Dim bankMatch As Boolean = ((SearchBankList IsNot Nothing) AndAlso (bank = SearchBankList(0))) OrElse ((SearchBankList Is Nothing) And (bank Is Nothing) And ((series.SeriesId.SeriesType = defaultAllBanksSeriesType)))
                 If mnemonicMatch And (seriesTypeMatch Or bankMatch) Then
                     If (Not bReadData) Then
-                        Dim lastUpdate As Nullable(Of DateTime)
-                        attr = TranslateAttributes(series, lastUpdate, lastUpdate, lastUpdate)
+                        Dim unspecifiedDate As Nullable(Of DateTime)
+                        attr = TranslateAttributes(series, unspecifiedDate, unspecifiedDate, unspecifiedDate)
                         Exit Sub
                     Else
                         ' In VB, comparing a string to Nothing with = also matches the empty
@@ -371,7 +370,7 @@ Public Class Database
         ' known and left empty when only a type is given.
         If ((seriesType Is Nothing) And (bank Is Nothing)) Then
             seriesType = defaultAllBanksSeriesType
-        ElseIf ((seriesType Is Nothing) Or (bank Is Nothing = False)) Then
+        ElseIf ((seriesType Is Nothing) Or (bank IsNot Nothing)) Then
             seriesIds(0).Bank = bank
         End If
         seriesIds(0).Mnemonic = mnemonic
@@ -384,8 +383,6 @@ Public Class Database
 
         Dim unspecifiedStartDate As New Nullable(Of DateTime)
         Dim unspecifiedEndDate As New Nullable(Of DateTime)
-        Dim startDate As New Nullable(Of DateTime)
-        Dim endDate As New Nullable(Of DateTime)
 
         Dim refreshResults As Magellan.IgiRefreshResult() = Nothing
         Try
@@ -404,8 +401,8 @@ Public Class Database
             Throw New System.Runtime.InteropServices.COMException(String.Empty, -2147220480)
         ElseIf ((result.Status = Magellan.SeriesStatus.NotExists) Or (result.Status = Magellan.SeriesStatus.InvalidMnemonic) Or (result.Status = Magellan.SeriesStatus.InvalidSeriesType) Or (result.Status = Magellan.SeriesStatus.InvalidBank)) Then
             ' The message carries the id as it was requested, without the revision.
-            Dim accessKey As String = GetIdString(seriesIds(0), False)
-            Throw New System.Runtime.InteropServices.COMException(accessKey, -2147220491)
+            Dim message As String = GetIdString(seriesIds(0), False)
+            Throw New System.Runtime.InteropServices.COMException(message, -2147220491)
         ElseIf (result.Status = Magellan.SeriesStatus.Ambiguous) Then
             Throw New System.Runtime.InteropServices.COMException(String.Empty, -2147220481)
         ElseIf (result.Status = Magellan.SeriesStatus.Unsubscribed) Then
@@ -464,8 +461,8 @@ Public Class Database
                     Dim bankMatch As Boolean = ((SearchBankList IsNot Nothing) AndAlso (bank = SearchBankList(0))) OrElse ((SearchBankList Is Nothing) And (bank Is Nothing) And ((series.SeriesId.SeriesType = defaultAllBanksSeriesType)))
                     If mnemonicMatch And (seriesTypeMatch Or bankMatch) Then
                         If (Not bReadData) Then
-                            Dim lastUpdate As Nullable(Of DateTime)
-                            attr = TranslateAttributes(series, lastUpdate, lastUpdate, lastUpdate)
+                            Dim unspecifiedDate As Nullable(Of DateTime)
+                            attr = TranslateAttributes(series, unspecifiedDate, unspecifiedDate, unspecifiedDate)
                             Exit Sub
                         Else
                             If ((seriesType = Nothing) OrElse (seriesType.Length = 0)) Then
@@ -479,7 +476,7 @@ Public Class Database
             igiIds(i) = New Magellan.IgiSeriesIdForRefresh
             If ((seriesType Is Nothing) And (bank Is Nothing)) Then
                 seriesType = defaultAllBanksSeriesType
-            ElseIf ((seriesType Is Nothing) Or (bank Is Nothing = False)) Then
+            ElseIf ((seriesType Is Nothing) Or (bank IsNot Nothing)) Then
                 igiIds(i).Bank = bank
             End If
             igiIds(i).Mnemonic = mnemonic
@@ -494,8 +491,6 @@ Public Class Database
 
         Dim unspecifiedStartDate As New Nullable(Of DateTime)
         Dim unspecifiedEndDate As New Nullable(Of DateTime)
-        Dim startDate As New Nullable(Of DateTime)
-        Dim endDate As New Nullable(Of DateTime)
 
         Dim refreshResults As Magellan.IgiRefreshResult() = Nothing
         Try
@@ -729,9 +724,9 @@ Public Class Database
     ''' <summary>
     ''' Codes 1, 2, 6, 9 and 10 return Nothing, while 0 and unlisted codes return "default".
     ''' </summary>
-    Private Shared Function IGIDistToEViewsLohi(ByVal IgiConv As Integer) As String
+    Private Shared Function IGIDistToEViewsLohi(ByVal IgiDist As Integer) As String
         Dim EViewsLohi As String = Nothing
-        Select Case IgiConv
+        Select Case IgiDist
             Case 5
                 EViewsLohi = "const_a"
             Case 4
