@@ -6,7 +6,6 @@ Public Class clsUtil
         Dim viPos As Integer
         Dim vsProxyServer As String
         Dim vsProxyUser As String
-        Dim vsProxyPassword As String
         Dim vsProxyDomain As String
         Dim viProxyPort As Integer
         Dim vbSSL As Boolean
@@ -39,11 +38,9 @@ Public Class clsUtil
                     vsProxyUser = mgr.proxyUser
                 End If
                 If vsProxyDomain > "" Then
-                    Dim myCred As New NetworkCredential(vsProxyUser, mgr.proxyPassword, vsProxyDomain)
-                    proxy.Credentials = myCred
+                    proxy.Credentials = New NetworkCredential(vsProxyUser, mgr.proxyPassword, vsProxyDomain)
                 Else
-                    Dim myCred As New NetworkCredential(vsProxyUser, mgr.proxyPassword)
-                    proxy.Credentials = myCred
+                    proxy.Credentials = New NetworkCredential(vsProxyUser, mgr.proxyPassword)
                 End If
             End If
             rws.Proxy = proxy
