@@ -26,11 +26,11 @@ Partial Class PreferencesDialog
         Me.OK_Button = New System.Windows.Forms.Button()
         Me.Cancel_Button = New System.Windows.Forms.Button()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.SeriesPerReadLabel = New System.Windows.Forms.Label()
         Me.SeriesPerRead = New System.Windows.Forms.TextBox()
-        Me.Label1 = New System.Windows.Forms.Label()
-        Me.MaxSearchResults = New System.Windows.Forms.TextBox()
         Me.MnemonicLabel = New System.Windows.Forms.Label()
+        Me.MaxSearchResults = New System.Windows.Forms.TextBox()
+        Me.MaxSearchResultsLabel = New System.Windows.Forms.Label()
         Me.Mnemonic = New System.Windows.Forms.ComboBox()
         Me.TimeoutLabel = New System.Windows.Forms.Label()
         Me.Timeout = New System.Windows.Forms.TextBox()
@@ -74,11 +74,11 @@ Partial Class PreferencesDialog
         '
         'GroupBox1
         '
-        Me.GroupBox1.Controls.Add(Me.Label2)
+        Me.GroupBox1.Controls.Add(Me.SeriesPerReadLabel)
         Me.GroupBox1.Controls.Add(Me.SeriesPerRead)
-        Me.GroupBox1.Controls.Add(Me.Label1)
-        Me.GroupBox1.Controls.Add(Me.MaxSearchResults)
         Me.GroupBox1.Controls.Add(Me.MnemonicLabel)
+        Me.GroupBox1.Controls.Add(Me.MaxSearchResults)
+        Me.GroupBox1.Controls.Add(Me.MaxSearchResultsLabel)
         Me.GroupBox1.Controls.Add(Me.Mnemonic)
         Me.GroupBox1.Controls.Add(Me.TimeoutLabel)
         Me.GroupBox1.Controls.Add(Me.Timeout)
@@ -88,14 +88,14 @@ Partial Class PreferencesDialog
         Me.GroupBox1.TabIndex = 1
         Me.GroupBox1.TabStop = False
         '
-        'Label2
+        'SeriesPerReadLabel
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(19, 118)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(116, 13)
-        Me.Label2.TabIndex = 14
-        Me.Label2.Text = "Series per read request"
+        Me.SeriesPerReadLabel.AutoSize = True
+        Me.SeriesPerReadLabel.Location = New System.Drawing.Point(19, 118)
+        Me.SeriesPerReadLabel.Name = "SeriesPerReadLabel"
+        Me.SeriesPerReadLabel.Size = New System.Drawing.Size(116, 13)
+        Me.SeriesPerReadLabel.TabIndex = 14
+        Me.SeriesPerReadLabel.Text = "Series per read request"
         '
         'SeriesPerRead
         '
@@ -104,14 +104,14 @@ Partial Class PreferencesDialog
         Me.SeriesPerRead.Size = New System.Drawing.Size(73, 20)
         Me.SeriesPerRead.TabIndex = 2
         '
-        'Label1
+        'MnemonicLabel
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(19, 24)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(113, 13)
-        Me.Label1.TabIndex = 12
-        Me.Label1.Text = "Preferred Series Name"
+        Me.MnemonicLabel.AutoSize = True
+        Me.MnemonicLabel.Location = New System.Drawing.Point(19, 24)
+        Me.MnemonicLabel.Name = "MnemonicLabel"
+        Me.MnemonicLabel.Size = New System.Drawing.Size(113, 13)
+        Me.MnemonicLabel.TabIndex = 12
+        Me.MnemonicLabel.Text = "Preferred Series Name"
         '
         'MaxSearchResults
         '
@@ -120,14 +120,14 @@ Partial Class PreferencesDialog
         Me.MaxSearchResults.Size = New System.Drawing.Size(73, 20)
         Me.MaxSearchResults.TabIndex = 1
         '
-        'MnemonicLabel
+        'MaxSearchResultsLabel
         '
-        Me.MnemonicLabel.AutoSize = True
-        Me.MnemonicLabel.Location = New System.Drawing.Point(19, 73)
-        Me.MnemonicLabel.Name = "MnemonicLabel"
-        Me.MnemonicLabel.Size = New System.Drawing.Size(173, 13)
-        Me.MnemonicLabel.TabIndex = 10
-        Me.MnemonicLabel.Text = "Max Series returned during Search:"
+        Me.MaxSearchResultsLabel.AutoSize = True
+        Me.MaxSearchResultsLabel.Location = New System.Drawing.Point(19, 73)
+        Me.MaxSearchResultsLabel.Name = "MaxSearchResultsLabel"
+        Me.MaxSearchResultsLabel.Size = New System.Drawing.Size(173, 13)
+        Me.MaxSearchResultsLabel.TabIndex = 10
+        Me.MaxSearchResultsLabel.Text = "Max Series returned during Search:"
         '
         'Mnemonic
         '
@@ -181,13 +181,13 @@ Partial Class PreferencesDialog
     Friend WithEvents OK_Button As System.Windows.Forms.Button
     Friend WithEvents Cancel_Button As System.Windows.Forms.Button
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents MaxSearchResults As System.Windows.Forms.TextBox
     Friend WithEvents MnemonicLabel As System.Windows.Forms.Label
+    Friend WithEvents MaxSearchResults As System.Windows.Forms.TextBox
+    Friend WithEvents MaxSearchResultsLabel As System.Windows.Forms.Label
     Friend WithEvents Mnemonic As System.Windows.Forms.ComboBox
     Friend WithEvents TimeoutLabel As System.Windows.Forms.Label
     Friend WithEvents Timeout As System.Windows.Forms.TextBox
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents SeriesPerReadLabel As System.Windows.Forms.Label
     Friend WithEvents SeriesPerRead As System.Windows.Forms.TextBox
 
 End Class
