@@ -391,7 +391,7 @@ Public Class EiaParser
 
     Public Function ReadSeries(ByRef id As String, Optional ByVal skipSeriesData As Boolean = False, Optional ByRef seriesInfo As EiaSeriesInfo = Nothing) As Boolean
         Dim i As Integer
-        Dim idWasFound, dataReadOK As Boolean
+        Dim idWasFound As Boolean
         Dim desc, freq, startText, endText As String
         Dim lastUpdate As Date
 
@@ -413,7 +413,6 @@ Public Class EiaParser
         ' Scan the attributes: default is just to store them as X - EViews Genr decides whether or not to accept
         i = 0
 
-        dataReadOK = False
         idWasFound = False
         desc = Nothing
         freq = Nothing
@@ -485,7 +484,6 @@ Public Class EiaParser
                     i += 1
 
                 ElseIf val = "data" Then
-                    dataReadOK = True
                     If Not skipSeriesData Then
                         If Not ReadSeriesObservations() Then Return False
                     Else
